@@ -339,7 +339,7 @@ Module mainModule
     End Function
 
     Private Function Bytes_To_String2(ByVal bytes_Input As Byte()) As String
-        Dim x As Text.StringBuilder = New Text.StringBuilder(bytes_Input.Length * 2)
+        Dim x As System.Text.StringBuilder = New System.Text.StringBuilder(bytes_Input.Length * 2)
         For Each b As Byte In bytes_Input
             x.Append(b.ToString("X02"))
         Next
@@ -892,8 +892,8 @@ ZZ1:
     End Function
 
     Function from852(ByVal inString As String) As String
-        Dim oEncoder As Text.Encoding
-        oEncoder = Text.Encoding.GetEncoding("ibm852")
+        Dim oEncoder As System.Text.Encoding
+        oEncoder = System.Text.Encoding.GetEncoding("ibm852")
 
         Dim oBytes As Byte()
         oBytes = System.Text.Encoding.Default.GetBytes(inString)
