@@ -156,7 +156,7 @@ Module mainModule
             Case "convertfiletobase64"
                 ConvertFileToBase64(CStr(par2), CStr(par3))
             Case "imagetoraw"
-                GetRawImageData(par2)
+                GetRawImageData(Image.FromFile(par2))
             Case "home"
                 csv_to_jpk(CStr(par2))
             Case "bank"
@@ -208,7 +208,7 @@ Module mainModule
 
         If IO.File.Exists("b.txt") Then IO.File.Delete("b.txt")
         If IO.File.Exists("c.txt") Then IO.File.Delete("c.txt")
-        Dim exponent = "10001"
+        Dim exponent = "010001"
 
         Dim ciphertext2 As String
 
@@ -216,7 +216,7 @@ Module mainModule
             Dim aes2 As New RijndaelManaged With {
             .BlockSize = 128, 'aes128
             .KeySize = 128,
-            .Key = HexStringToBytes("AES_KEY_HEX_PLACEHOLDER_32_CHARS"),
+            .Key = HexStringToBytes(pass),
             .Mode = CipherMode.ECB,
             .Padding = PaddingMode.Zeros
        }
@@ -238,7 +238,7 @@ Module mainModule
            "<Exponent>" + HexToBase64(exponent) + "</Exponent>" +
            "</RSAKeyValue>"
     )
-            Dim StringKey = HexStringToBytes("AES_KEY_HEX_PLACEHOLDER_32_CHARS")
+            Dim StringKey = HexStringToBytes(pass)
 
             IO.File.WriteAllText("b.txt", csp.ToXmlString(False))
         End If
@@ -247,7 +247,7 @@ Module mainModule
         Dim aes As New RijndaelManaged With {
         .BlockSize = 128, 'aes128
         .KeySize = 128,
-        .Key = HexStringToBytes("AES_KEY_HEX_PLACEHOLDER_32_CHARS"),
+        .Key = HexStringToBytes(pass),
         .Mode = CipherMode.ECB,
         .Padding = PaddingMode.Zeros
         }
@@ -322,7 +322,7 @@ Module mainModule
         End If
         Dim wynik As String
         For i As Integer = 0 To Shex.Length - 1 Step 2
-            wynik += Convert.ToString(Hex(Shex.Substring(i, 2)))
+            wynik += Shex.Substring(i, 2)
         Next
         Return wynik
     End Function
@@ -475,7 +475,7 @@ Module mainModule
 
             nn = at(";", linia) : If nn > 0 Then c17 = CStr(kropka_na_przecinek(Mid(linia, 1, nn - 1))) : linia = Mid(linia, nn + 1, Len(linia) - nn)
 
-            nn = at(";", linia) : If nn > 0 Then c18 = CStr(kropka_na_przecinek(Mid(linia, 1, nn - 1))) : linia = Mid(linia, nn + 1, Len(linia) - nn) Else c18 = linia
+            nn = at(";", linia) : If nn > 0 Then c18 = CStr(kropka_na_przecinek(Mid(linia, 1, nn - 1))) : linia = Mid(linia, nn + 1, Len(linia) - nn) Else c18 = CStr(kropka_na_przecinek(linia))
 
             C_sw2.Write("""" & c1 & """,""" & c2 & """,""" & Trim(c7 & " " & c8) & """,""" & Trim(c3 & " " & c4 & " " & c5 & " " & c11) & """,""""," & """" & c6 & """,""" & Trim(c9 & " " & c10) & """,""" & Trim(c4 & " " & c5 & " " & c11) & """,""""," & """" & c14 & """,""" & c13 & """,""" & c12 & """,""""," & """""," & """" & x1 & """,""" & c17 & """,""" & c18 & """" & ControlChars.CrLf)
 
