@@ -180,7 +180,7 @@ Module mainModule
         Dim script As Object = CreateObject("MSScriptControl.ScriptControl")
         script.Language = "JScript"
 
-        Dim url As String = "https://wl-api.mf.gov.pl/api/check/nip/" + sNIP + "/bank-account/" + nr_bank + "?date=" + Format(Now, "yyyy-MM-dd")
+        Dim url As String = adres_uslugi("https://wl-api.mf.gov.pl/api/check/nip/" + sNIP + "/bank-account/" + nr_bank + "?date=" + Format(Now, "yyyy-MM-dd"))
 
         Dim req As Object = CreateObject("WinHttp.WinHttpRequest.5.1")
         Dim sOut As String
@@ -514,9 +514,9 @@ NN:
         Try
             Dim webClient1 As New System.Net.WebClient
             If Mid(sdata_waluty, 7, 4) = Format(Now, "yyyy") Then
-                webClient1.DownloadFile("http://www.nbp.pl/Kursy/xml/dir.txt", "temp/dir.txt")
+                webClient1.DownloadFile(adres_uslugi("http://www.nbp.pl/Kursy/xml/dir.txt"), "temp/dir.txt")
             Else
-                webClient1.DownloadFile("http://www.nbp.pl/Kursy/xml/dir" & Mid(sdata_waluty, 7, 4) & ".txt", "temp/dir.txt")
+                webClient1.DownloadFile(adres_uslugi("http://www.nbp.pl/Kursy/xml/dir" & Mid(sdata_waluty, 7, 4) & ".txt"), "temp/dir.txt")
             End If
 
         Catch ex As Exception
@@ -545,7 +545,7 @@ NN:
 
         Try
             Dim webClient2 As New System.Net.WebClient
-            webClient2.DownloadFile("http://www.nbp.pl/kursy/xml/" & plik_kursow & ".xml", "temp/" & plik_kursow & ".xml")
+            webClient2.DownloadFile(adres_uslugi("http://www.nbp.pl/kursy/xml/" & plik_kursow & ".xml"), "temp/" & plik_kursow & ".xml")
 
         Catch ex As Exception
 
@@ -609,18 +609,18 @@ ZZ1:
         Re.Pattern = "caption2_b-3.*?\>(.*?)<"
         Dim xmlhttp As Object = CreateObject("MSXML2.ServerXMLHTTP.6.0")
         xmlhttp.SetTimeouts(5000, 5000, 5000, 5000)
-        xmlhttp.Open("GET", "https://ppuslugi.mf.gov.pl/_/", True)
+        xmlhttp.Open("GET", adres_uslugi("https://ppuslugi.mf.gov.pl/_/"), True)
         xmlhttp.Send()
         xmlhttp.WaitForResponse()
         Dim fastverlast As String = xmlhttp.GetResponseHeader("Fast-Ver-Last")
 
-        xmlhttp.Open("POST", "https://ppuslugi.mf.gov.pl/_/ExecuteAction", True)
+        xmlhttp.Open("POST", adres_uslugi("https://ppuslugi.mf.gov.pl/_/ExecuteAction"), True)
         xmlhttp.Send("ACTION__=1005" & "&" & "FAST_VERLAST__=" & fastverlast)
         xmlhttp.WaitForResponse()
 
         fastverlast = xmlhttp.GetResponseHeader("Fast-Ver-Last")
 
-        xmlhttp.Open("POST", "https://ppuslugi.mf.gov.pl/_/EventOccurred", True)
+        xmlhttp.Open("POST", adres_uslugi("https://ppuslugi.mf.gov.pl/_/EventOccurred"), True)
         xmlhttp.Send("b-6=NIP&b-7=" & nip & "&DOC_MODAL_ID__=0&EVENT__=b-8&FAST_VERLAST__=" & fastverlast)
 
         xmlhttp.WaitForResponse()
@@ -780,7 +780,7 @@ ZZ1:
         Dim jsonText As String
         Dim script As Object = CreateObject("MSScriptControl.ScriptControl")
         script.Language = "JScript"
-        Dim url As String = "https://ec.europa.eu/taxation_customs/vies/rest-api/ms/" & pNIP_KRAJ & "/vat/" & pNIP & ""
+        Dim url As String = adres_uslugi("https://ec.europa.eu/taxation_customs/vies/rest-api/ms/" & pNIP_KRAJ & "/vat/" & pNIP & "")
 
         Dim req As Object = CreateObject("WinHttp.WinHttpRequest.5.1")
         Dim ii As Integer
@@ -933,7 +933,7 @@ ZZ1:
 
             Dim resb As Byte()
             Try
-                resb = www.UploadData("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc", "POST", bytes)
+                resb = www.UploadData(adres_uslugi("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc"), "POST", bytes)
             Catch ex As Exception
 
                 Return
@@ -981,7 +981,7 @@ ZZ1:
 
             Dim resb As Byte()
             Try
-                resb = www.UploadData("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc", "POST", bytes)
+                resb = www.UploadData(adres_uslugi("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc"), "POST", bytes)
             Catch ex As Exception
 
 
@@ -1075,7 +1075,7 @@ ZZ1:
 
             Dim resb As Byte()
             Try
-                resb = www.UploadData("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc", "POST", bytes)
+                resb = www.UploadData(adres_uslugi("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc"), "POST", bytes)
             Catch ex As Exception
 
                 Return
@@ -1120,7 +1120,7 @@ ZZ1:
 
             Dim resb As Byte()
             Try
-                resb = www.UploadData("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc", "POST", bytes)
+                resb = www.UploadData(adres_uslugi("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc"), "POST", bytes)
             Catch ex As Exception
 
                 Return
@@ -1381,6 +1381,13 @@ ZZ1:
         If Len(d1) < 15 Then Return d1
         Dim data As String = Mid(d1, 9, 2) & "." & Mid(d1, 6, 2) & "." & Mid(d1, 1, 4) & " " & Mid(d1, 12, 5)
         Return data
+    End Function
+
+    Function adres_uslugi(ByVal adres As String) As String
+        ' SERWER (np. http://127.0.0.1:8080) kieruje usługi na ten komputer: jego adres, a za nim ścieżka adresu
+        Dim serwer As String = Environment.GetEnvironmentVariable("SERWER")
+        If Len(serwer) = 0 Then Return adres
+        Return serwer.TrimEnd("/"c) & New Uri(adres).PathAndQuery
     End Function
 
 End Module
