@@ -160,7 +160,7 @@ Module mainModule
             Case "home"
                 csv_to_jpk(CStr(par2))
             Case "bank"
-                Podatnik_Info_bank(CStr(par2), CStr(par3))
+                Console.WriteLine(Podatnik_Info_bank(CStr(par2), CStr(par3)))
             Case "aes_encrypt"
                 AES_Encrypt(CStr(par2), CStr(par3), CStr(par4))
         End Select

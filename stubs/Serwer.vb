@@ -1,5 +1,5 @@
 ' Replacement, for tries and tests on this machine, for the public services that the jobs reach:
-' NBP's tables (Nbp.vb), GUS BIR, the MF VAT status page, the MF white list, EU VIES.
+' NBP's tables (Nbp.vb), GUS BIR (Gus.vb), the MF VAT status page and the MF white list (Mf.vb), EU VIES.
 ' Listens on 127.0.0.1 at the port given and computes each answer from the request and dane.xml.
 ' Start: mono Stubs.exe <port>, then App.exe with SERWER=http://127.0.0.1:<port>
 Module Serwer
@@ -13,11 +13,15 @@ Module Serwer
         Console.WriteLine("gotowy")
         Do
             Dim k As Net.HttpListenerContext = sluchacz.GetContext()
+            Dim tresc As String = New IO.StreamReader(k.Request.InputStream, Text.Encoding.UTF8).ReadToEnd()
             Dim czesci() As String = k.Request.Url.AbsolutePath.ToLower.Trim("/"c).Split("/"c)
             Dim odpowiedz As String = Nothing
             Try
                 Select Case czesci(0)
                     Case "kursy" : odpowiedz = Nbp.Odpowiedz(czesci)
+                    Case "wsbir" : odpowiedz = Gus.Odpowiedz(k.Request, tresc)
+                    Case "_" : odpowiedz = Mf.StatusVat(k, If(czesci.Length > 1, czesci(1), ""), tresc)
+                    Case "api" : odpowiedz = Mf.BialaLista(czesci)
                 End Select
             Catch ex As Exception
                 Console.Error.WriteLine(ex)
