@@ -25,7 +25,9 @@ Module mainModule
     Dim M_data_dec As String ' Data Deklaracji 
     Dim M_nr_partii As String
 
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
+    Public Sub Sleep(ByVal dwMilliseconds As Long)
+        Threading.Thread.Sleep(dwMilliseconds)
+    End Sub
     Dim sciezka_do_pliku As String
 
     Dim rd As String ' czy umie czytać

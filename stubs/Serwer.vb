@@ -1,5 +1,5 @@
 ' Replacement, for tries and tests on this machine, for the public services that the jobs reach:
-' NBP's tables (Nbp.vb), GUS BIR (Gus.vb), the MF VAT status page and the MF white list (Mf.vb), EU VIES.
+' NBP's tables (Nbp.vb), GUS BIR (Gus.vb), the MF VAT status page and the MF white list (Mf.vb), EU VIES (Vies.vb).
 ' Listens on 127.0.0.1 at the port given and computes each answer from the request and dane.xml.
 ' Start: mono Stubs.exe <port>, then App.exe with SERWER=http://127.0.0.1:<port>
 Module Serwer
@@ -22,6 +22,7 @@ Module Serwer
                     Case "wsbir" : odpowiedz = Gus.Odpowiedz(k.Request, tresc)
                     Case "_" : odpowiedz = Mf.StatusVat(k, If(czesci.Length > 1, czesci(1), ""), tresc)
                     Case "api" : odpowiedz = Mf.BialaLista(czesci)
+                    Case "taxation_customs" : odpowiedz = Vies.Odpowiedz(czesci)
                 End Select
             Catch ex As Exception
                 Console.Error.WriteLine(ex)

@@ -80,5 +80,19 @@ Public Class TestyUslug
     Public Sub Bank_wypisuje_czy_konto_jest_na_bialej_liscie(ByVal konto As String, ByVal komunikat As String)
         Assert.Equal(komunikat & Environment.NewLine, App(Folder(), uslugi.Adres, "bank", "6792000002", konto))
     End Sub
+    <Fact>
+    Public Sub Nip_unijny_z_vies_pisze_nazwe_po_30_znakow_i_adres()
+        Dim f = Folder()
+        App(f, uslugi.Adres, "nip", "CZ12345678", "firma.txt")
+        Assert.Equal("STAVEBNÍ SPOLEČNOST NOVÁK A SY" & vbCrLf & "NOVÉ S.R.O." & vbCrLf & "11-000" & vbCrLf & "PRAHA 1" & vbCrLf & "DLOUHÁ 15" & vbCrLf,
+                     Plik(f, "firma.txt", Encoding.GetEncoding(852)))
+    End Sub
+
+    <Fact>
+    Public Sub Nip_unijny_spoza_vies_ponawia_i_nie_pisze_pliku()
+        Dim f = Folder()
+        App(f, uslugi.Adres, "nip", "DE999999999", "firma.txt")
+        Assert.False(File.Exists(Path.Combine(f, "firma.txt")))
+    End Sub
 
 End Class
