@@ -1,6 +1,3 @@
-Imports System.IO
-Imports Xunit
-
 ' The jobs that need no service: convertfiletobase64, imagetoraw, home, aes_encrypt; and the gate in Main.
 Public Class TestyPlikow
 

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Text
-Imports Xunit
-
 ' The jobs that reach the public services, against their replacement in stubs/ (its data: stubs/dane.xml).
 <Collection("uslugi")>
 Public Class TestyUslug

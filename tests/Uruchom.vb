@@ -1,6 +1,3 @@
-Imports System.IO
-Imports Xunit
-
 ' Runs App.exe as the accounting program does: in a fresh folder holding a copy of the build output
 ' and an empty firma.dbf, as working folder, with LANG=pl_PL.UTF-8 and MONO_IOMAP=all.
 Public Module Uruchom

@@ -1,5 +1,3 @@
-Imports Xunit
-
 ' Starts the replacement for the public services (stubs/, Stubs.exe beside App.exe) on a free port
 ' of 127.0.0.1, for the tests of the "uslugi" collection; Adres is what SERWER gets.
 Public Class Uslugi
