@@ -54,10 +54,13 @@ Public Class TestyUslug
                      File.ReadAllLines(Path.Combine(f, "firma.txt")))
     End Sub
 
-    <Fact>
-    Public Sub Nip_spoza_rejestru_nie_pisze_pliku()
+    ' a NIP that GUS BIR doesn't hold; an EU VAT number that VIES finds invalid, asked again 10 times
+    <Theory>
+    <InlineData("1111111111")>
+    <InlineData("DE999999999")>
+    Public Sub Nip_spoza_rejestru_nie_pisze_pliku(ByVal nip As String)
         Dim f = Folder()
-        App(f, uslugi.Adres, "nip", "1111111111", "firma.txt")
+        App(f, uslugi.Adres, "nip", nip, "firma.txt")
         Assert.False(File.Exists(Path.Combine(f, "firma.txt")))
     End Sub
 
@@ -82,13 +85,6 @@ Public Class TestyUslug
         App(f, uslugi.Adres, "nip", "CZ12345678", "firma.txt")
         Assert.Equal("STAVEBNÍ SPOLEČNOST NOVÁK A SY" & vbCrLf & "NOVÉ S.R.O." & vbCrLf & "11-000" & vbCrLf & "PRAHA 1" & vbCrLf & "DLOUHÁ 15" & vbCrLf,
                      Plik(f, "firma.txt", Encoding.GetEncoding(852)))
-    End Sub
-
-    <Fact>
-    Public Sub Nip_unijny_spoza_vies_ponawia_i_nie_pisze_pliku()
-        Dim f = Folder()
-        App(f, uslugi.Adres, "nip", "DE999999999", "firma.txt")
-        Assert.False(File.Exists(Path.Combine(f, "firma.txt")))
     End Sub
 
 End Class
