@@ -57,7 +57,7 @@ End Class
 Public Class ServerXMLHTTP
     Inherits ZapytanieHttp
 
-    Public Sub SetTimeouts(ByVal nazwa As Integer, ByVal polaczenie As Integer, ByVal wyslanie As Integer, ByVal odbior As Integer)
+    Public Sub SetTimeouts(ByVal rozwiazanie As Integer, ByVal polaczenie As Integer, ByVal wyslanie As Integer, ByVal odbior As Integer)
         limit = polaczenie + wyslanie + odbior
     End Sub
 
