@@ -22,6 +22,7 @@ Public Class TestyPlikow
         App(f, Nothing, "convertfiletobase64", "we.txt", "wy.txt")
         Assert.False(File.Exists(Path.Combine(f, "wy.txt")))
     End Sub
+
     <Fact>
     Public Sub Imagetoraw_zapisuje_obraz_do_xxx_dat()
         Dim f = Folder()

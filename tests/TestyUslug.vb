@@ -23,6 +23,7 @@ Public Class TestyUslug
         App(f, uslugi.Adres, "waluta", kod, dzien, "kurs.txt")
         Assert.Equal(oczekiwany, Plik(f, "kurs.txt", Encoding.GetEncoding(852)))
     End Sub
+
     Private Const Czynny As String = "Podmiot o podanym identyfikatorze podatkowym NIP jest zarejestrowany jako podatnik VAT czynny"
     ' "się", "białej", "liście" as Konwert_PL maps them
     Private ReadOnly NaLiscie As String = "znajduje si" & Chr(169) & " na bia" & Chr(136) & "ej li" & Chr(152) & "cie"
@@ -79,6 +80,7 @@ Public Class TestyUslug
     Public Sub Bank_wypisuje_czy_konto_jest_na_bialej_liscie(ByVal konto As String, ByVal komunikat As String)
         Assert.Equal(komunikat & Environment.NewLine, App(Folder(), uslugi.Adres, "bank", "6792000002", konto))
     End Sub
+
     <Fact>
     Public Sub Nip_unijny_z_vies_pisze_nazwe_po_30_znakow_i_adres()
         Dim f = Folder()
