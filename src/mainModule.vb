@@ -122,7 +122,7 @@ Module mainModule
         If CDate(Format(Now, "yyyy.MM.dd")) > Convert.ToDateTime("2027.09.30") Or IO.File.Exists(Application.StartupPath & "/27/10/as.dbf") = True Then demo = True
 
         If File.Exists("firma.dbf") = True And demo = False Then
-            par1 = par1.ToLower
+            par1 = LCase(par1)
             Select Case par1
                 Case "nip" : Button2_Click(par1, par2, par3, par4, par5)
                 Case "waluta" : Button2_Click(par1, par2, par3, par4, par5)
