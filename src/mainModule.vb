@@ -455,7 +455,7 @@ Module mainModule
             nn = at(";", linia) : If nn > 0 Then s2 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
             nn = at(";", linia) : If nn > 0 Then c8 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
             nn = at(";", linia) : If nn > 0 Then s12 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
-            nn = at(";", linia) : If nn > 0 Then s13 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
+            nn = at(";", linia) : If nn > 0 Then c13 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
             nn = at(";", linia) : If nn > 0 Then c12 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
             nn = at(";", linia) : If nn > 0 Then s14 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
             nn = at(";", linia) : If nn > 0 Then s15 = Mid(linia, 1, nn - 1) : linia = Mid(linia, nn + 1, Len(linia) - nn)
