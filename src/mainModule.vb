@@ -397,7 +397,7 @@ Module mainModule
 
 
     Private Function csv_to_jpk(ByVal plik_txt As String)
-        If File.Exists(plik_txt) Then
+        If File.Exists(Application.StartupPath & "\" & plik_txt) Then
         Else
             GoTo NN
         End If
