@@ -802,6 +802,8 @@ ZZ1:
             If end_pos > 0 Then
                 id = Mid(jsonText, end_pos, 18)
                 If nalezy("FALSE", id.ToUpper) Then blad = True
+            Else
+                blad = True
             End If
             If blad Then Sleep(300) Else Exit For
         Next ii
