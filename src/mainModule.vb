@@ -1127,8 +1127,6 @@ ZZ1:
                 resb = www.UploadData(adres_uslugi("https://wyszukiwarkaregon.stat.gov.pl/wsBIR/UslugaBIRzewnPubl.svc"), "POST", bytes)
             Catch ex As Exception
 
-                Return
-
             End Try
         End If
 
