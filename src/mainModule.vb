@@ -915,7 +915,7 @@ ZZ1:
         Dim silos_id As String = ""
 
         If True Then
-            System.Net.ServicePointManager.SecurityProtocol = CType(3072, System.Net.SecurityProtocolType) ' TLS 1.2
+            System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
             www = New System.Net.WebClient
             www.Headers.Add("Content-Type", "application/soap+xml; charset=utf-8")
             Dim data As String = String.Empty
