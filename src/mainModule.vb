@@ -145,8 +145,7 @@ Module mainModule
                     If nalezy(Mid(par2, 1, 1), "QWERTYUIOPASDFGHJKLZXCVBNM") Then
                         Dim nip_kraj As String = Mid(par2.Replace("-", ""), 1, 2)
                         Dim nip As String = par2.Replace("-", "")
-                        Dim par3b As Integer = 3
-                        wyszukiwarka_vies(nip_kraj, Mid(nip, par3b, Len(par2.Replace("-", "")) - 2), par3)
+                        wyszukiwarka_vies(nip_kraj, Mid(nip, 3, Len(nip) - 2), par3)
                     Else
                         wyszukiwarka_nip(tylko_cyfry(par2), par3, par4)
                     End If
