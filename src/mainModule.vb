@@ -508,7 +508,7 @@ NN:
         Dim XmlObject As System.Xml.XmlDocument
         Dim Node As System.Xml.XmlNode
         Dim NodeList As System.Xml.XmlNodeList
-        Dim bbbb As Boolean
+        Dim znaleziono As Boolean
 
         Directory.CreateDirectory("temp")
 
@@ -553,11 +553,11 @@ NN:
             GoTo ZZ1
         End Try
 
-        bbbb = False
-        Dim cccc As String
-        Dim ddd As String = ""
-        Dim field As String
-        Dim fieldd As String
+        znaleziono = False
+        Dim przelicznik As String
+        Dim kurs As String = ""
+        Dim kod_waluty As String
+        Dim nazwa_waluty As String
         Try
             XmlObject = New System.Xml.XmlDocument
 
@@ -565,16 +565,16 @@ NN:
 
             NodeList = XmlObject.SelectNodes("/tabela_kursow/pozycja")
             For Each Node In NodeList
-                fieldd = Node.ChildNodes.Item(0).InnerText
-                cccc = Node.ChildNodes.Item(1).InnerText
-                field = Node.ChildNodes.Item(2).InnerText
-                ddd = Node.ChildNodes.Item(3).InnerText
-                If IsNumeric(ddd) Then
-                    ddd = Format(Convert.ToDouble(ddd), "N6")
+                nazwa_waluty = Node.ChildNodes.Item(0).InnerText
+                przelicznik = Node.ChildNodes.Item(1).InnerText
+                kod_waluty = Node.ChildNodes.Item(2).InnerText
+                kurs = Node.ChildNodes.Item(3).InnerText
+                If IsNumeric(kurs) Then
+                    kurs = Format(Convert.ToDouble(kurs), "N6")
                 End If
 
-                If field = xwaluta Then
-                    bbbb = True
+                If kod_waluty = xwaluta Then
+                    znaleziono = True
                     Exit For
                 End If
             Next Node
@@ -584,13 +584,13 @@ NN:
         End Try
 
 
-        If bbbb = True Then
-            If IsNumeric(ddd) Then
+        If znaleziono = True Then
+            If IsNumeric(kurs) Then
                 Dim fs1 As New System.IO.FileStream((Application.StartupPath & "\") + par4, System.IO.FileMode.Create, System.IO.FileAccess.Write)
 
                 Dim Sw2 As New System.IO.StreamWriter(fs1, System.Text.Encoding.GetEncoding("ibm852"))
 
-                Sw2.Write(ddd & vbCrLf)
+                Sw2.Write(kurs & vbCrLf)
                 Sw2.Write(sdata_waluty & vbCrLf)
                 Sw2.Close()
                 fs1.Close()
