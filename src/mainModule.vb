@@ -769,12 +769,12 @@ ZZ1:
 
     Public Sub wyszukiwarka_vies(ByVal pNIP_KRAJ, ByVal pNIP, ByVal par3)
 
-        Dim bbb As String = ""
+        Dim nazwa As String = ""
 
+        Dim nazwa2 As String = ""
+        Dim adres_kod As String = ""
         Dim adres_miasto As String = ""
         Dim adres_ulica As String = ""
-        Dim adres_kod As String = ""
-        Dim r_kraj As String = ""
 
         Dim blad = False
         Dim end_pos As Integer = 0
@@ -811,42 +811,42 @@ ZZ1:
             end_pos = jsonText.IndexOf("name")
             If end_pos > 0 Then id = Mid(jsonText, end_pos, 70)
             Dim adres01 As String = tnij(id)
-            bbb = Mid(adres01, 1, 30)
-            adres_miasto = Mid(adres01, 31, 30)
+            nazwa = Mid(adres01, 1, 30)
+            nazwa2 = Mid(adres01, 31, 30)
         End If
 
         If Not blad Then
             end_pos = jsonText.IndexOf("address")
             If end_pos > 0 Then id = Mid(jsonText, end_pos, 80)
             Dim adres02 As String = tnij(id)
-            r_kraj = tnij_ulica(adres02)
-            adres_ulica = tnij_kodp(adres02)
-            end_pos = adres_ulica.IndexOf(" ")
+            adres_ulica = tnij_ulica(adres02)
+            adres_kod = tnij_kodp(adres02)
+            end_pos = adres_kod.IndexOf(" ")
             If end_pos > 0 Then
-                adres02 = adres_ulica
-                adres_ulica = Mid(adres02, 1, end_pos)
-                adres_kod = Mid(adres02, end_pos + 2, Len(adres02) - 1)
+                adres02 = adres_kod
+                adres_kod = Mid(adres02, 1, end_pos)
+                adres_miasto = Mid(adres02, end_pos + 2, Len(adres02) - 1)
             End If
-            If Len(adres_ulica) = 5 Then adres_ulica = Mid(adres_ulica, 1, 2) & "-" & Mid(adres_ulica, 3, 3)
-            If Len(adres_ulica) = 4 Then adres_ulica = Mid(adres_ulica, 1, 2) & "-" & Mid(adres_ulica, 3, 2)
+            If Len(adres_kod) = 5 Then adres_kod = Mid(adres_kod, 1, 2) & "-" & Mid(adres_kod, 3, 3)
+            If Len(adres_kod) = 4 Then adres_kod = Mid(adres_kod, 1, 2) & "-" & Mid(adres_kod, 3, 2)
         End If
 
         If Not blad Then
 
-            bbb = bbb.ToUpper
+            nazwa = nazwa.ToUpper
+            nazwa2 = nazwa2.ToUpper
             adres_miasto = adres_miasto.ToUpper
             adres_kod = adres_kod.ToUpper
             adres_ulica = adres_ulica.ToUpper
-            r_kraj = r_kraj.ToUpper
 
             Dim fs1 As New System.IO.FileStream((Application.StartupPath & "\") + par3, System.IO.FileMode.Create, System.IO.FileAccess.Write)
             Dim Sw2 As New System.IO.StreamWriter(fs1, System.Text.Encoding.GetEncoding("ibm852"))
 
-            Sw2.Write(bbb & vbCrLf)
+            Sw2.Write(nazwa & vbCrLf)
+            Sw2.Write(nazwa2 & vbCrLf)
+            Sw2.Write(adres_kod & vbCrLf)
             Sw2.Write(adres_miasto & vbCrLf)
             Sw2.Write(adres_ulica & vbCrLf)
-            Sw2.Write(adres_kod & vbCrLf)
-            Sw2.Write(r_kraj & vbCrLf)
             Sw2.Close()
             fs1.Close()
         Else
