@@ -203,15 +203,15 @@ Module mainModule
     End Function
 
     Public Function AES_Encrypt(filename As String, pass As String, base64 As String) As String
-        Dim ciphertext As String = ""
+        Dim zawartosc As String = ""
 
-        If IO.File.Exists(filename) Then ciphertext = IO.File.ReadAllText(filename)
+        If IO.File.Exists(filename) Then zawartosc = IO.File.ReadAllText(filename)
 
         If IO.File.Exists("b.txt") Then IO.File.Delete("b.txt")
         If IO.File.Exists("c.txt") Then IO.File.Delete("c.txt")
         Dim exponent = "010001"
 
-        Dim ciphertext2 As String
+        Dim ciphertext As String
 
         If base64 = "base64" Then
             Dim aes2 As New RijndaelManaged With {
@@ -221,21 +221,20 @@ Module mainModule
             .Mode = CipherMode.ECB,
             .Padding = PaddingMode.Zeros
        }
-            Dim ttt As Byte() = Encoding.ASCII.GetBytes(ciphertext)
+            Dim ttt As Byte() = Encoding.ASCII.GetBytes(zawartosc)
 
             Using encryptor = aes2.CreateEncryptor()
                 ' The encryption takes place here
                 Dim result = encryptor.TransformFinalBlock(ttt, 0, ttt.Length)
-                ciphertext2 = HexToBase64(BytesToHexString(result))
+                ciphertext = HexToBase64(BytesToHexString(result))
             End Using
-            IO.File.WriteAllText("b.txt", ciphertext2)
+            IO.File.WriteAllText("b.txt", ciphertext)
         Else
             Dim csp As New System.Security.Cryptography.RSACryptoServiceProvider(2048)
-            Dim ciphertext64 As String = HexToBase64(ciphertext)
 
             csp.FromXmlString(
            "<RSAKeyValue>" +
-           "<Modulus>" + HexToBase64(CStr(toU32hex(ciphertext))) + "</Modulus>" +
+           "<Modulus>" + HexToBase64(CStr(toU32hex(zawartosc))) + "</Modulus>" +
            "<Exponent>" + HexToBase64(exponent) + "</Exponent>" +
            "</RSAKeyValue>"
     )
@@ -253,13 +252,13 @@ Module mainModule
         .Padding = PaddingMode.Zeros
         }
 
-        Dim key As Byte() = HexStringToBytes("00000000000000000000000000000000") ' plaintext with 16 bytes of zeroes
+        Dim plaintext As Byte() = HexStringToBytes("00000000000000000000000000000000") ' plaintext with 16 bytes of zeroes
 
         Dim tt As String
 
         Using encryptor = aes.CreateEncryptor()
             ' The encryption takes place here
-            Dim result = encryptor.TransformFinalBlock(key, 0, key.Length)
+            Dim result = encryptor.TransformFinalBlock(plaintext, 0, plaintext.Length)
             tt = BytesToHexString(result)
         End Using
         IO.File.WriteAllText("c.txt", Mid(tt, 1, 6))
