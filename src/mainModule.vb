@@ -906,7 +906,7 @@ ZZ1:
     Public Sub wyszukiwarka_nip(ByVal pNIP, ByVal par3, ByVal par4)
 
 
-        Dim ccc As String = ""
+        Dim sid As String = ""
         Dim regon As String = ""
         Dim www As System.Net.WebClient
         Dim rtbr As New Windows.Forms.RichTextBox
@@ -949,9 +949,9 @@ ZZ1:
             startIdx = rtbr.Text.IndexOf(startHTMLTagName)
             endIdx = rtbr.Text.IndexOf(endHTMLTagName)
             If startIdx > -1 AndAlso endIdx > -1 Then
-                ccc = Mid(rtbr.Text, startIdx + startHTMLTagName.Length + 1, endIdx - startIdx - startHTMLTagName.Length)
+                sid = Mid(rtbr.Text, startIdx + startHTMLTagName.Length + 1, endIdx - startIdx - startHTMLTagName.Length)
 
-                rtbr.Text = ccc
+                rtbr.Text = sid
             End If
         End If
 
@@ -959,7 +959,7 @@ ZZ1:
 
             www = New System.Net.WebClient()
             www.Headers.Add("Content-Type", "application/soap+xml; charset=utf-8")
-            www.Headers.Add("sid", ccc)
+            www.Headers.Add("sid", sid)
 
 
             Dim data As String = String.Empty
@@ -1055,7 +1055,7 @@ ZZ1:
 
             www = New System.Net.WebClient()
             www.Headers.Add("Content-Type", "application/soap+xml; charset=utf-8")
-            www.Headers.Add("sid", ccc)
+            www.Headers.Add("sid", sid)
 
             Dim data As String = String.Empty
 
@@ -1113,7 +1113,7 @@ ZZ1:
             data = data & "</soap:Header>" & Environment.NewLine
             data = data & "<soap:Body>" & Environment.NewLine
             data = data & "<ns:Wyloguj>" & Environment.NewLine
-            data = data & "<ns:pIdentyfikatorSesji>" & ccc & "</ns:pIdentyfikatorSesji>" & Environment.NewLine
+            data = data & "<ns:pIdentyfikatorSesji>" & sid & "</ns:pIdentyfikatorSesji>" & Environment.NewLine
             data = data & "</ns:Wyloguj>" & Environment.NewLine
             data = data & "</soap:Body>" & Environment.NewLine
             data = data & "</soap:Envelope>" & Environment.NewLine
@@ -1190,7 +1190,7 @@ ZZ1:
             adres_dodat1 = Konwert_PL(adres_dodat1)
             adres_dodat2 = Konwert_PL(adres_dodat2)
 
-            Dim xxx5 As String = "" : Dim xxx4 As String = ""
+            Dim status_vat As String = "" : Dim status_bank As String = ""
             Dim mmx As New Microsoft.VisualBasic.Devices.Computer
             Dim pppc As String = ""
             Try
@@ -1202,13 +1202,13 @@ ZZ1:
             If Convert.ToString(par4).ToLower = "false" Then
             Else
                 Try
-                    xxx5 = Check_NIP(pNIP)
+                    status_vat = Check_NIP(pNIP)
                 Catch ex As Exception
 
                 End Try
                 If Len(par4) > 0 Then
                     Try
-                        xxx4 = Konwert_PL(Podatnik_Info_bank(pNIP, par4))
+                        status_bank = Konwert_PL(Podatnik_Info_bank(pNIP, par4))
                     Catch ex As Exception
 
                     End Try
@@ -1223,8 +1223,8 @@ ZZ1:
 
             Sw2.Write(IIf(Len(adres04) > 0, adres04, adres03) + vbCrLf)
             Sw2.Write(IIf(Len(adres_ulica) > 0, adres_ulica, adres03) + " " + adres_dodat1 + IIf(Len(adres_dodat2) > 0, "/" & adres_dodat2, "") + vbCrLf)
-            If Len(xxx5) > 10 Then Sw2.Write(xxx5 & vbCrLf)
-            If Len(xxx4) > 10 Then Sw2.Write(xxx4 & vbCrLf)
+            If Len(status_vat) > 10 Then Sw2.Write(status_vat & vbCrLf)
+            If Len(status_bank) > 10 Then Sw2.Write(status_bank & vbCrLf)
 
 
             Sw2.Close()
