@@ -1237,7 +1237,7 @@ ZZ1:
 
     Public Function nip_czynny(pNIP, par3)
 
-        Dim xxx As String = Check_NIP(pNIP)
+        Dim status_vat As String = Check_NIP(pNIP)
         Dim fs1 As New System.IO.FileStream((Application.StartupPath & "\") + par3, System.IO.FileMode.Create, System.IO.FileAccess.Write)
 
         Dim Sw2 As New System.IO.StreamWriter(fs1, System.Text.Encoding.Default)
@@ -1247,7 +1247,7 @@ ZZ1:
         Sw2.Write(vbCrLf)
         Sw2.Write(vbCrLf)
 
-        If Len(xxx) > 10 Then Sw2.Write(xxx & vbCrLf)
+        If Len(status_vat) > 10 Then Sw2.Write(status_vat & vbCrLf)
 
         Sw2.Close()
         fs1.Close()
