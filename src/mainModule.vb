@@ -124,20 +124,20 @@ Module mainModule
         If File.Exists("firma.dbf") = True And demo = False Then
             par1 = LCase(par1)
             Select Case par1
-                Case "nip" : Button2_Click(par1, par2, par3, par4, par5)
-                Case "waluta" : Button2_Click(par1, par2, par3, par4, par5)
-                Case "czynny_nip" : Button2_Click(par1, par2, par3, par4, par5)
-                Case "convertfiletobase64" : Button2_Click(par1, par2, par3, par4, par5)
-                Case "imagetoraw" : Button2_Click(par1, par2, par3, par4, par5)
-                Case "home" : Button2_Click(par1, par2, par3, par4, par5)
-                Case "bank" : Button2_Click(par1, par2, par3, par4, par5)
-                Case "aes_encrypt" : Button2_Click(par1, par2, par3, par4, par5)
+                Case "nip" : wykonaj_polecenie(par1, par2, par3, par4, par5)
+                Case "waluta" : wykonaj_polecenie(par1, par2, par3, par4, par5)
+                Case "czynny_nip" : wykonaj_polecenie(par1, par2, par3, par4, par5)
+                Case "convertfiletobase64" : wykonaj_polecenie(par1, par2, par3, par4, par5)
+                Case "imagetoraw" : wykonaj_polecenie(par1, par2, par3, par4, par5)
+                Case "home" : wykonaj_polecenie(par1, par2, par3, par4, par5)
+                Case "bank" : wykonaj_polecenie(par1, par2, par3, par4, par5)
+                Case "aes_encrypt" : wykonaj_polecenie(par1, par2, par3, par4, par5)
             End Select
         Else
         End If
 
     End Sub
-    Function Button2_Click(par1, par2, par3, par4, par5)
+    Function wykonaj_polecenie(par1, par2, par3, par4, par5)
         Select Case par1.ToString.ToLower
 
             Case "nip"
